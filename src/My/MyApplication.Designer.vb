@@ -15,7 +15,7 @@ Namespace My
         End Sub
 
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = My.Forms.frmImportar
+            Me.MainForm = My.Forms.frmPrincipal
         End Sub
     End Class
 End Namespace
