@@ -88,7 +88,7 @@ Module ClientHelpers
             Dim in_t2 As Integer = Asc(_cl_desarrollo.Chars(KeyPosition))
             Dim _xor As Integer = in_t2 Xor _asc
             If _xor > 0 And _xor <= 113 Then
-                re_texto += "<CHARACTER_TABLE>".Chars(_xor - 1)
+                re_texto += "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789 |*\._-:/áéíóúÁÉÍÓÚñÑüÜ,;!¡?¿()[]{}<>=+&%$#@'~^°ªºç".Chars(_xor - 1)
             End If
             n_long -= 1
             KeyPosition += 1
@@ -108,7 +108,7 @@ Module ClientHelpers
         While n_long < Texto.Length
             in_t1 = 0
             While in_t1 = 0
-                in_t1 = InStr("<CHARACTER_TABLE>", Texto.Chars(n_long), CompareMethod.Binary)
+                in_t1 = InStr("ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789 |*\._-:/áéíóúÁÉÍÓÚñÑüÜ,;!¡?¿()[]{}<>=+&%$#@'~^°ªºç", Texto.Chars(n_long), CompareMethod.Binary)
                 If in_t1 = 0 Then
                     Texto = Texto.Substring(0, n_long) + Mid(Texto, n_long + 2)
                 End If
