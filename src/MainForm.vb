@@ -22,9 +22,6 @@ Partial Public Class MainForm
     End Sub
 
     Friend Sub CloseProgress()
-        Me.BeginInvoke(Sub()
-                           Me.Progreso.Style = ProgressBarStyle.Continuous
-                           Me.Progreso.Value = Me.Progreso.Maximum
-                       End Sub)
+        Me.SetProgress(Me.Progreso.Maximum)
     End Sub
 End Class

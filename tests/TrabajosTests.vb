@@ -4,7 +4,7 @@ Imports InstalarClave40Est
 
 Public Class TrabajosTests
 
-    Private Shared ReadOnly Temporal As String = IO.Path.GetTempPath() & "YSICCLAVE40EST"
+    Friend Shared ReadOnly Temporal As String = IO.Path.GetTempPath() & "YSICCLAVE40EST"
     Private Shared ReadOnly Instalador As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Instalador.exe")
 
     Private Shared Function Llamar(ByVal f As frmPrincipal, ByVal nombre As String, ByVal ParamArray args() As Object) As Object

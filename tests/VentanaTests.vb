@@ -25,8 +25,8 @@ Public Class VentanaTests
 
     <Fact>
     Public Sub LaVentanaAbreConSusImagenesYCreaLaCarpetaTemporal()
-        If IO.Directory.Exists(IO.Path.GetTempPath() & "YSICCLAVE40EST") Then
-            IO.Directory.Delete(IO.Path.GetTempPath() & "YSICCLAVE40EST", True)
+        If IO.Directory.Exists(TrabajosTests.Temporal) Then
+            IO.Directory.Delete(TrabajosTests.Temporal, True)
         End If
         Using f As frmPrincipal = CrearVentana()
             Assert.Equal("Actualización", f.Text)
@@ -35,7 +35,7 @@ Public Class VentanaTests
             Assert.NotNull(f.Icon)
             Assert.Equal("Descargar e Instalar Clave 40", f.cmdDescargar.Text)
             Assert.Equal("Actualización", ClientHelpers.MessageTitle)
-            Assert.True(IO.Directory.Exists(IO.Path.GetTempPath() & "YSICCLAVE40EST"))
+            Assert.True(IO.Directory.Exists(TrabajosTests.Temporal))
 
             Dim evento As MethodInfo = GetType(Control).GetMethod("OnMouseEnter", BindingFlags.Instance Or BindingFlags.NonPublic)
             evento.Invoke(f.cmdDescargar, New Object() {EventArgs.Empty})
