@@ -173,6 +173,11 @@ Module ClientHelpers
         Dim buf As Byte() = New Byte(CInt(lg * 1.1)) {}
         Using stream As GZipStream = New GZipStream(ms, CompressionMode.Decompress)
             Dim cont As Integer = stream.Read(buf, 0, buf.Length)
+            Dim leidos As Integer = cont
+            While leidos > 0
+                leidos = stream.Read(buf, cont, buf.Length - cont)
+                cont += leidos
+            End While
             ReDim Preserve buf(cont - 1)
             stream.Close()
         End Using
@@ -210,10 +215,16 @@ Module ClientHelpers
     End Sub
 
     Friend Sub MarkBusyComplete()
+        If _msgespera Is Nothing Then
+            Exit Sub
+        End If
         _msgespera.CloseProgress()
     End Sub
 
     Friend Sub UpdateBusyProgress(ByVal numero As Integer)
+        If _msgespera Is Nothing Then
+            Exit Sub
+        End If
         _msgespera.SetBusyProgress(numero)
     End Sub
 End Module

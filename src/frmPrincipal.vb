@@ -50,7 +50,7 @@ Partial Public Class frmPrincipal
     Private Function AnalizarResultadoPermisos() As Boolean
         Dim aTmp() As String
         Dim Respuesta As String = ClientHelpers.ExecuteOperation(2, String.Empty)
-        If Respuesta = "NOT_FOUND" Then
+        If Respuesta = "NOT_FOUND" OrElse Respuesta = "0" Then
             Return False
         ElseIf Respuesta = "NOT_AUTHORIZED" Then
             ClientHelpers.ShowMessage("No tiene autorización para descargar actualizaciones", MsgBoxStyle.Information)
@@ -71,7 +71,7 @@ Partial Public Class frmPrincipal
 
         ClientHelpers.UpdateBusyText("Buscando Actualización...")
         strRespuesta = ClientHelpers.ExecuteOperation(3, "PaqueteClave40Est" & CStr(3))
-        If strRespuesta = "NOT_FOUND" Then
+        If strRespuesta = "NOT_FOUND" OrElse strRespuesta = "0" Then
             Return False
         ElseIf strRespuesta = "NOT_AUTHORIZED" Then
             ClientHelpers.ShowMessage("No tiene autorización para descargar actualizaciones", MsgBoxStyle.Information)
@@ -130,7 +130,7 @@ Partial Public Class frmPrincipal
         Dim intTamañoBuffer As Integer
         Dim lngBytesLeidos As Integer
         Dim webReq As HttpWebRequest
-        Dim webResponse As HttpWebResponse
+        Dim webResponse As HttpWebResponse = Nothing
         Dim lenTmp As Integer
         Dim dtmTime As DateTime
 
@@ -154,7 +154,7 @@ Partial Public Class frmPrincipal
             lenTmp = oStream.Read(buffer, 0, intTamañoBuffer)
             lngBytesLeidos = lngBytesLeidos + lenTmp
             While lenTmp <> 0
-                Me.Progreso.Value = CInt(lngBytesLeidos / intTamañoBuffer)
+                Me.Progreso.Value = Math.Min(CInt(lngBytesLeidos / intTamañoBuffer), Me.Progreso.Maximum)
                 iStream.Write(buffer, 0, lenTmp)
                 dtmTime = Now.AddMilliseconds(10)
                 Do While dtmTime > Now
@@ -171,6 +171,9 @@ Partial Public Class frmPrincipal
             Return String.Empty
         Catch ex As Exception
             Try
+                If webResponse IsNot Nothing Then
+                    webResponse.Close()
+                End If
                 iStream.Close()
                 oStream.Close()
                 iStream.Dispose()

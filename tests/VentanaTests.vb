@@ -65,6 +65,9 @@ Public Class VentanaTests
             ClientHelpers.HideBusy()
             Esperar(Function() espera.IsDisposed)
             Assert.True(espera.IsDisposed)
+            ' Sin ventana de espera, el avance y el cierre de la barra no hacen nada.
+            ClientHelpers.UpdateBusyProgress(1)
+            ClientHelpers.MarkBusyComplete()
         End Using
     End Sub
 End Class
