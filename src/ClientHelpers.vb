@@ -100,7 +100,7 @@ Module ClientHelpers
     End Function
 
     Friend Function EncodeText(ByVal Texto As String) As String
-        Dim in_t1, in_t2, n_long As Integer
+        Dim in_t1, n_long As Integer
         n_long = 0
         Dim KeyPosition As Integer = 0
         Dim re_texto As String = String.Empty
@@ -152,19 +152,17 @@ Module ClientHelpers
 
     Friend Function ShowMessage(ByVal Texto As String, ByVal ty As MsgBoxStyle) As MsgBoxResult
         HideBusy()
-        Dim Msg_Box As String = Texto
-        Dim Botones As Integer = 6
-        Return MsgBox(Msg_Box, ty, MessageTitle)
+        Return MsgBox(Texto, ty, MessageTitle)
     End Function
 
     Friend Sub LaunchProcess(ByVal _appOP As String, ByVal _cadenaArg As String)
-        Dim msgR As New Process()
-        Dim msgI As ProcessStartInfo = msgR.StartInfo
-        msgI.FileName = _appOP
-        msgI.Arguments = _cadenaArg.Replace("|"c, Chr(34))
-        msgI.UseShellExecute = True
-        msgI = Nothing
-        msgR.Start()
+        Dim proceso As New Process()
+        Dim datosInicio As ProcessStartInfo = proceso.StartInfo
+        datosInicio.FileName = _appOP
+        datosInicio.Arguments = _cadenaArg.Replace("|"c, Chr(34))
+        datosInicio.UseShellExecute = True
+        datosInicio = Nothing
+        proceso.Start()
     End Sub
 
     '' SE EXTRAE EN MEMORIA EL CONTENIDO DE LA ESTRUCTURA COMPRIMIDA GZIP
@@ -187,11 +185,11 @@ Module ClientHelpers
 
     Private _msgespera As BusyIndicator
 
-    Friend Function ShowBusy(ByVal _f As System.Windows.Forms.Form, ByVal _fg As Byte, ByVal _fc As Integer) As Boolean
+    Friend Function ShowBusy(ByVal _f As System.Windows.Forms.Form, ByVal _kind As Byte, ByVal _steps As Integer) As Boolean
         If _msgespera IsNot Nothing Then
             Return False
         End If
-        _msgespera = New BusyIndicator(_f, _fg, _fc)
+        _msgespera = New BusyIndicator(_f, _kind, _steps)
         Dim _ts As Date = Now
         While Now < DateAdd(DateInterval.Second, 1, _ts)
             System.Windows.Forms.Application.DoEvents()
