@@ -65,12 +65,12 @@ Partial Public Class frmPrincipal
         Dim strClave As String
         Dim aTmp() As String
         Dim strArchivo As String
-        Dim intNumeroBytesValidar As Byte
-        Dim lngNumeroBytesEliminar As Long
+        Dim intTipoReemplazo As Byte
+        Dim lngNumeroBytes As Long
 
 
         ClientHelpers.UpdateBusyText("Buscando Actualización...")
-        strRespuesta = ClientHelpers.ExecuteOperation(3, "PaqueteClave40Est" & CStr(3))
+        strRespuesta = ClientHelpers.ExecuteOperation(3, "PaqueteClave40Est3")
         If strRespuesta = "NOT_FOUND" OrElse strRespuesta = "0" Then
             Return False
         ElseIf strRespuesta = "NOT_AUTHORIZED" Then
@@ -82,8 +82,8 @@ Partial Public Class frmPrincipal
 
         strArchivo = String.Empty
         strClave = String.Empty
-        intNumeroBytesValidar = 0
-        lngNumeroBytesEliminar = 0
+        intTipoReemplazo = 0
+        lngNumeroBytes = 0
         aTmp = Split(strRespuesta, "****")
         For Each strTmp As String In aTmp
             If strTmp.Length > 0 Then
@@ -92,8 +92,8 @@ Partial Public Class frmPrincipal
                 If str(1).ToLower.Contains("archivo") Then
                     strClave = str(4)
                     strArchivo = Me.DirectorioTemporal & str(5)
-                    intNumeroBytesValidar = CByte(str(6))
-                    lngNumeroBytesEliminar = CLng(str(7))
+                    intTipoReemplazo = CByte(str(6))
+                    lngNumeroBytes = CLng(str(7))
                     Exit For
                 End If
             End If
@@ -115,7 +115,7 @@ Partial Public Class frmPrincipal
         End If
 
         ClientHelpers.UpdateBusyText("Validando Hash...")
-        Me.EliminarBytesArchivo(strArchivo, lngNumeroBytesEliminar, intNumeroBytesValidar)
+        Me.EliminarBytesArchivo(strArchivo, lngNumeroBytes, intTipoReemplazo)
 
         ' iniciar instalacion
         System.Threading.Thread.Sleep(2000)
