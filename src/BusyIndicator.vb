@@ -3,7 +3,7 @@ Friend NotInheritable Class BusyIndicator
 
     Private _finished As Boolean
     Private _worker As System.ComponentModel.BackgroundWorker
-    Private _state As BusyIndicator.WorkerState
+    Private _state As WorkerState
     Private _ownerForm As Form
     Private _kind As Byte
     Private _steps As Integer
